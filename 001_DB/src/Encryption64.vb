@@ -18,7 +18,7 @@ Friend Class Encryption64
         Dim inputByteArray(stringToDecrypt.Length) As Byte
         key = System.Text.Encoding.UTF8.GetBytes(Left(sEncryptionKey, 8))
         Dim des As New DESCryptoServiceProvider
-        inputByteArray = Convert.FromBase64String(stringToDecrypt)
+        inputByteArray = System.Convert.FromBase64String(stringToDecrypt)
         Dim ms As New System.IO.MemoryStream
         Dim cs As CryptoStream = New CryptoStream(ms, des.CreateDecryptor(key, IV), CryptoStreamMode.Write)
         cs.Write(inputByteArray, 0, inputByteArray.Length)
@@ -38,7 +38,7 @@ Friend Class Encryption64
         cs.Write(inputByteArray, 0, inputByteArray.Length)
         cs.FlushFinalBlock()
 
-        Return Convert.ToBase64String(ms.ToArray())
+        Return System.Convert.ToBase64String(ms.ToArray())
 
     End Function
     Function GetPID() As String
@@ -47,6 +47,9 @@ Friend Class Encryption64
 
             Return CStr(moItem.GetPropertyValue("ProcessorID"))
         Next
+    End Function
+    Function GetLicenseKeyByProcessorID(ByVal licenseKey As String) As String
+        Return DecryptFromBase64String(licenseKey, GetPID)
     End Function
     Function MySecretCode() As String
         Return "SECRET_CODE_PLACEHOLDER"

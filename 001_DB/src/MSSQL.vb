@@ -1042,8 +1042,8 @@ Public Class MSSQL
         End If
         m = New cMobile(CountryCode)
         m.Mobile = MSISDN
+        CheckMobile = m.IsMobile()
         MSISDN = m.Mobile
-        Return m.IsMobile()
 
     End Function
 

@@ -309,12 +309,12 @@ Public Class clsEvt
                 Try
                     ws = New VGsm.vgsm
                     e64 = New Encryption64
-                    vGSMpwd = e64.DecryptFromBase64String(.vGSM_Password, "ENCRYPTION_KEY_PLACEHOLDER")
-                    ProxyPwd = e64.DecryptFromBase64String(.Proxy_Password, "ENCRYPTION_KEY_PLACEHOLDER")
+                    vGSMpwd = e64.DecryptFromBase64String(.vGSM_Password, "<encryption-key>")
+                    ProxyPwd = e64.DecryptFromBase64String(.Proxy_Password, "<encryption-key>")
 
                     If .Proxy_Required Then
                         Dim prox As System.Net.WebProxy
-                        prox = New System.Net.WebProxy(.Proxy_Server, .Proxy_Port)
+                        prox = New System.Net.WebProxy(.Proxy_Server, CInt(.Proxy_Port))
                         ' Credentials are attached only when both the user name and the password
                         ' are non-empty.
                         If Not .Proxy_Username.Equals(String.Empty) And Not ProxyPwd.Equals(String.Empty) Then
@@ -369,7 +369,7 @@ Public Class clsEvt
                         Try
                             ' SmtpServer is a shared static setting, so it is assigned before
                             ' every send.
-                            System.Web.Mail.SmtpMail.SmtpServer = .EesSmtp
+                            System.Web.Mail.SmtpMail.SmtpServer = .EES_SMTP
                             System.Web.Mail.SmtpMail.Send("noreply@alerts.example", emailaddr, "Windows event alert", emailbody)
                         Catch ex As Exception
 

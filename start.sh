@@ -1,0 +1,14 @@
+#!/usr/bin/env bash
+# Starts FenteRixConfig (default) or, with "service", the FenteRix service from the install folder
+# bin/, with the shared event-log folder and the gateway stand-in.
+cd "$(dirname "$0")"
+export MONO_IOMAP=all MONO_EVENTLOG_TYPE=local:$PWD/bin/eventlog
+mkdir -p bin/eventlog/Application bin/eventlog/System
+bash stubs/gateway/start.sh >/dev/null || exit 1
+if [ "${1:-}" = service ]; then
+  exec mono-service -l:bin/FenteRix.lock bin/FenteRix.exe
+elif [ -n "${DISPLAY:-}" ]; then
+  exec mono bin/FenteRixConfig.exe
+else
+  exec xvfb-run -a mono bin/FenteRixConfig.exe
+fi
