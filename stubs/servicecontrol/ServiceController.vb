@@ -5,6 +5,7 @@
 
 Public Enum ServiceControllerStatus
     Stopped = 1
+    StartPending = 2
     Running = 4
 End Enum
 
@@ -31,13 +32,22 @@ Public Class ServiceController
         Return 0
     End Function
 
+    ' The host runs the service once it catches SIGTERM (bit 15 of SigCgt), so that a stop runs the
+    ' service's stop; before that it is still starting.
     Public ReadOnly Property Status As ServiceControllerStatus
         Get
-            Return If(HostId() = 0, ServiceControllerStatus.Stopped, ServiceControllerStatus.Running)
+            Dim id As Integer = HostId()
+            If id = 0 Then Return ServiceControllerStatus.Stopped
+            For Each line As String In File.ReadAllLines("/proc/" & id & "/status")
+                If line.StartsWith("SigCgt:") AndAlso (Convert.ToUInt64(line.Substring(7).Trim, 16) And &H4000UL) <> 0 Then Return ServiceControllerStatus.Running
+            Next
+            Return ServiceControllerStatus.StartPending
         End Get
     End Property
 
+    ' A lock file left by a host that no longer runs would stop mono-service from starting.
     Public Sub Start()
+        If HostId() = 0 Then File.Delete(LockFile)
         Run("mono-service", "-l:""" & LockFile & """ """ & Path.Combine(Folder, ServiceName & ".exe") & """")
     End Sub
 
