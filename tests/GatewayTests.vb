@@ -3,7 +3,7 @@ Imports System.Xml.Serialization
 
 ''' <summary>
 ''' The hosted gateway and licence server through the programs, against the gateway stand-in
-''' (stubs/gateway, started here by its start.sh): balance check and registration through frmConfig,
+''' (stubs/gateway, which .ci/run starts): balance check and registration through frmConfig,
 ''' SendEvt through clsEvt's sent row. Each test adds an account of its own to the stand-in's
 ''' accounts file (stubs/gateway/state/accounts.txt) and reads its outbox beside it.
 ''' </summary>
@@ -13,16 +13,9 @@ Public Class GatewayTests
     Private Shared ReadOnly GatewayDir As String = Path.GetFullPath(Path.Combine(FormHarness.Folder, "..", "..", "stubs", "gateway"))
     Private Shared ReadOnly Accounts As String = Path.Combine(GatewayDir, "state", "accounts.txt")
     Private Shared ReadOnly Outbox As String = Path.Combine(GatewayDir, "state", "outbox.txt")
-    Private Shared started As Boolean
 
     Public Sub New()
         FormHarness.Reset()
-        If Not started Then
-            Dim p As Process = Process.Start(New ProcessStartInfo("bash", """" & Path.Combine(GatewayDir, "start.sh") & """") With {.UseShellExecute = False})
-            p.WaitForExit()
-            Assert.Equal(0, p.ExitCode)
-            started = True
-        End If
     End Sub
 
     ''' <summary>Adds an account with this credit; returns its user name (password "secret1").</summary>

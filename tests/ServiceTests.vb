@@ -71,7 +71,7 @@ Public Class ServiceTests
         FormHarness.CallPrivate(service, "OnStart", New Object() {New String() {}})
         Write("FenteRixSvc", EventLogEntryType.Error, 11)
         Dim monitor = CType(service.GetType.GetField("monitors", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(service), List(Of FenteRix.clsEvt)).Single
-        Dim rows As DataRow() = WaitRows(monitor.SentItemDT, 1)
+        WaitRows(monitor.SentItemDT, 1)
         FormHarness.CallPrivate(service, "OnStop")
         Dim history As String = Directory.GetFiles(Path.Combine(FormHarness.Folder, "sent"), "Application_*.xml").Single
         Dim ds As New DataSet
@@ -119,18 +119,34 @@ Public Class ServiceTests
     End Sub
 
     <Fact>
-    Public Sub GatewayAnswersAreRecordedInTheSentRow()
+    Public Sub EesQueuesTheSmsInTheGatewayDatabaseAndMailsTheAlert()
+        Dim cs As String = "Data Source=127.0.0.1,1433;Initial Catalog=EES;User ID=sa;Password=sa;"
+        Dim cfg As New DB.Config(cs)
+        If cfg.GetValue("EES", "CountryCode") Is Nothing Then cfg.NewValue("EES", "CountryCode", "65", "")
+        cfg.Dispose()
+        DbTests.ClearOut(-1, "6597770001")
+        Dim ees As FenteRix.EvtSettings = Settings("demouser", "demopass")
+        ees.SendVia = FenteRix.EvtSettings.DeliveryOption.EES
+        ees.EES_Connectionstring = cs
+        ees.EES_SMTP = "127.0.0.1"
+        ees.SendMsg_Source = True
+        ees.Recipient_Mobile = "97770001"
         Dim rules As DataTable = New FenteRix.EvtConfig().Log
-        AddRule(rules, 1, {EventLogEntryType.Error}, "answers", "*")
-        Dim monitors = {New FenteRix.clsEvt("Application", rules, Settings("demouser", "demopass")),
-                        New FenteRix.clsEvt("Application", rules, Settings("demouser", "wrongpass")),
-                        New FenteRix.clsEvt("Application", rules, Settings("pooruser", "poorpass"))}
-        Write("answers", EventLogEntryType.Error, 1)
-        Dim statuses = monitors.Select(Function(m) CStr(WaitRows(m.SentItemDT, 1).Single()("Status"))).ToArray
-        Assert.Equal({"OK", "Invalid username/ password", "Insufficient credit"}, statuses)
-        For Each m In monitors
-            m.Dispose()
-        Next
+        AddRule(rules, 1, {EventLogEntryType.Error}, "eesalert", "*")
+        Dim monitor As New FenteRix.clsEvt("Application", rules, ees)
+        Dim smtpLog As String = Path.Combine(If(Environment.GetEnvironmentVariable("EES_RUN_DIR"), "/tmp/ees-standin"), "smtp.log")
+        Write("eesalert", EventLogEntryType.Error, 5)
+        Dim until As DateTime = DateTime.Now.AddSeconds(20)
+        Do While (DbTests.Exec("SELECT SMSText FROM tblOutLog WHERE MSISDN=@p0", "6597770001").Count = 0 OrElse
+                  Not File.ReadAllText(smtpLog).Contains("eesalert")) AndAlso DateTime.Now < until
+            Threading.Thread.Sleep(200)
+        Loop
+        monitor.Dispose()
+        Assert.StartsWith("RuleID: 1", CStr(DbTests.Exec("SELECT SMSText FROM tblOutLog WHERE MSISDN=@p0", "6597770001")(0)("SMSText")))
+        Dim mail As String = File.ReadAllText(smtpLog)
+        Assert.Contains("ops@example.org", mail)
+        Assert.Contains("Windows event alert", mail)
+        Assert.Contains("eesalert", mail)
     End Sub
 
     <Fact>
