@@ -150,7 +150,7 @@ Public Class ServiceTests
     End Sub
 
     <Fact>
-    Public Sub ServiceTabRunsAndStopsTheService()
+    Public Sub ServiceTabRunsRestartsAndStopsTheService()
         Dim rules As New FenteRix.EvtConfig
         AddRule(rules.Log, 1, {EventLogEntryType.Error}, "*", "*")
         rules.WriteXml(Path.Combine(FormHarness.Folder, "rules.xml"))
@@ -160,12 +160,14 @@ Public Class ServiceTests
                                  f.btnRun.PerformClick()
                                  Assert.Equal("Running", f.lblService.Text)
                                  Assert.False(f.btnRun.Enabled)
+                                 f.btnRestart.PerformClick()
+                                 Assert.Equal("Running", f.lblService.Text)
                                  f.btnStop.PerformClick()
                                  Assert.Equal("Stopped", f.lblService.Text)
                                  Assert.True(f.btnRun.Enabled)
                              End Sub)
         Assert.Empty(FormHarness.Boxes)
-        Assert.Single(Directory.GetFiles(Path.Combine(FormHarness.Folder, "sent")))
+        Assert.NotEmpty(Directory.GetFiles(Path.Combine(FormHarness.Folder, "sent")))
     End Sub
 
 End Class
