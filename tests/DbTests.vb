@@ -4,7 +4,7 @@
 Imports System.Data.SqlClient
 
 Public Class DbTests
-    Shared ReadOnly Cs As String = If(Environment.GetEnvironmentVariable("EES_CS"),
+    Friend Shared ReadOnly Cs As String = If(Environment.GetEnvironmentVariable("EES_CS"),
         "Data Source=127.0.0.1,1433;Initial Catalog=EES;User ID=sa;Password=sa;")
     ReadOnly gw As DB.MSSQL
 

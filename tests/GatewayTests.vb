@@ -3,7 +3,7 @@ Imports System.Xml.Serialization
 
 ''' <summary>
 ''' The hosted gateway and licence server through the programs, against the gateway stand-in
-''' (stubs/gateway, which .ci/run starts): balance check and registration through frmConfig,
+''' (stubs/gateway, which tests/run.sh starts): balance check and registration through frmConfig,
 ''' SendEvt through clsEvt's sent row. Each test adds an account of its own to the stand-in's
 ''' accounts file (stubs/gateway/state/accounts.txt) and reads its outbox beside it.
 ''' </summary>

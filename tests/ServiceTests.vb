@@ -2,7 +2,7 @@ Imports System.Reflection
 
 ''' <summary>
 ''' The FenteRix service's jobs: start, match, compose, deliver through the gateway stand-in (which
-''' .ci/run starts), stop and history; then the matching rules of clsEvt and the Service tab.
+''' tests/run.sh starts), stop and history; then the matching rules of clsEvt and the Service tab.
 ''' </summary>
 <Collection("frmConfig")>
 Public Class ServiceTests
@@ -120,14 +120,13 @@ Public Class ServiceTests
 
     <Fact>
     Public Sub EesQueuesTheSmsInTheGatewayDatabaseAndMailsTheAlert()
-        Dim cs As String = "Data Source=127.0.0.1,1433;Initial Catalog=EES;User ID=sa;Password=sa;"
-        Dim cfg As New DB.Config(cs)
+        Dim cfg As New DB.Config(DbTests.Cs)
         If cfg.GetValue("EES", "CountryCode") Is Nothing Then cfg.NewValue("EES", "CountryCode", "65", "")
         cfg.Dispose()
         DbTests.ClearOut(-1, "6597770001")
         Dim ees As FenteRix.EvtSettings = Settings("demouser", "demopass")
         ees.SendVia = FenteRix.EvtSettings.DeliveryOption.EES
-        ees.EES_Connectionstring = cs
+        ees.EES_Connectionstring = DbTests.Cs
         ees.EES_SMTP = "127.0.0.1"
         ees.SendMsg_Source = True
         ees.Recipient_Mobile = "97770001"

@@ -1,6 +1,7 @@
 #!/usr/bin/env bash
 # Builds everything, starts the gateway, SQL Server and SMTP stand-ins (a running one is left as it
-# is) and runs the tests under Mono, the windows under Xvfb, with a fresh event-log folder. Prints the closing line "N passed, N failed"; exits non-zero when a test fails.
+# is) and runs the tests under Mono, the windows under Xvfb, with a fresh event-log folder.
+# Prints the closing line "N passed, N failed"; exits non-zero when a test fails.
 set -uo pipefail
 cd "$(dirname "$0")/.."
 dotnet build tests/Tests.vbproj -nologo -v quiet || exit 1
