@@ -126,6 +126,8 @@ Public Class DbTests
         AddDevice(21, "O", "N", "Ready", "N", "N")
         AddDevice(121, "I", "Y", "Pause", "N", "N")
         Exec("DELETE FROM tblDevices WHERE VirtualPort=@p0", "Y")
+        Dim user As String = Nothing, pw As String = Nothing
+        Assert.False(gw.GetVPort(user, pw)) ' no virtual port: its reader is closed all the same
         AddDevice(221, "B", "N", "Ready", "N", "Y", "vuser")
         Dim ports = gw.GetDevices().Rows.Cast(Of DataRow).Select(Function(x) CInt(x("COMPort"))).ToList()
         Assert.Contains(21, ports) : Assert.DoesNotContain(121, ports) : Assert.DoesNotContain(221, ports)
@@ -137,7 +139,6 @@ Public Class DbTests
         Dim r = gw.GetTable("SELECT Status, LastUpdate FROM tblDevices WHERE COMPort=21").Rows(0)
         Assert.Equal("Ready", r(0))
         Assert.InRange(CDate(r(1)), Now.AddMinutes(-1), Now.AddMinutes(1))
-        Dim user As String = Nothing, pw As String = Nothing
         Assert.True(gw.GetVPort(user, pw))
         Assert.Equal({"vuser", "vuser-pw"}, {user, pw})
     End Sub
@@ -177,9 +178,9 @@ Public Class DbTests
 
     <Fact> Sub Rule_NumbersGetTheCountryCode()
         ClearOut(30)
-        gw.InsertSMSNow({"9123 4567", "091234568", "+44 7700 900123", "12"}, "hello", 1, 30)
-        Assert.Equal({"6591234567", "6591234568", "447700900123"}, OutRows(30).Cast(Of DataRow).Select(Function(x) CStr(x("MSISDN"))).ToArray())
-        Assert.Equal({2, 1}, {gw.LocalSMSCount, gw.GlobalSMSCount})
+        gw.InsertSMSNow({"9123 4567", "091234568", "+44 7700 900123", "0065 9123 4569", "12"}, "hello", 1, 30)
+        Assert.Equal({"6591234567", "6591234568", "447700900123", "6591234569"}, OutRows(30).Cast(Of DataRow).Select(Function(x) CStr(x("MSISDN"))).ToArray())
+        Assert.Equal({3, 1}, {gw.LocalSMSCount, gw.GlobalSMSCount})
     End Sub
 
     <Fact> Sub Rule_LongTextIsSplitInto160CharacterParts()
@@ -187,6 +188,9 @@ Public Class DbTests
         Dim s = Text(400)
         gw.InsertSMS2("ALERTS", "83100031", s, 31, Now.AddMinutes(-1), 2, 2, 5, 3)
         Assert.Equal({s.Substring(0, 160), s.Substring(160, 160), s.Substring(320)}, OutRows(31).Cast(Of DataRow).Select(Function(x) CStr(x("SMSText"))).ToArray())
+        ClearOut(31, "6583100031")
+        gw.InsertSMSNow("83100031", s.Substring(0, 320), 3, 31L) ' an exact multiple: no empty third part
+        Assert.Equal({s.Substring(0, 160), s.Substring(160, 160)}, Exec("SELECT SMSText FROM tblOutLog WHERE MSISDN=@p0 ORDER BY OutLogID", "6583100031").Cast(Of DataRow).Select(Function(x) CStr(x(0))).ToArray())
     End Sub
 
     <Fact> Sub Rule_UnicodeTextIsSplitInto70CharacterParts()
@@ -196,6 +200,9 @@ Public Class DbTests
         Dim r = OutRows(32)
         Assert.Equal({s.Substring(0, 70), s.Substring(70)}, r.Cast(Of DataRow).Select(Function(x) CStr(x("SMSText"))).ToArray())
         Assert.Equal(9L, r(0)("ExtLinkID"))
+        ClearOut(32)
+        gw.InsertSMS({"83200032"}, s.Substring(0, 70), 32, Now.AddMinutes(-1), 9, 2) ' an exact multiple: one part
+        Assert.Equal(1, OutRows(32).Count)
     End Sub
 
     <Fact> Sub Rule_RouteTakesTheLeastLoadedPortOfTheNumbersRange()
@@ -230,11 +237,11 @@ Public Class DbTests
 
     <Fact> Sub Rule_KeywordIsAPrefixAnyCaseAndStarTakesTheRestOfItsPort()
         Exec("DELETE FROM tblKeyword")
-        For Each k In {New Object() {"STOP", 0, 2}, New Object() {"*", 5, 9}}
+        For Each k In {New Object() {"STOP", 0, 2}, New Object() {"STOP", 5, 3}, New Object() {"*", 5, 9}}
             Exec("INSERT INTO tblKeyword (Keyword,Port,ProcessID,ProcessName) VALUES (@p0,@p1,@p2,@p3)", k(0), k(1), k(2), "p" & k(2))
         Next
         Dim sms As New DB.MSSQL.NewSMSBlock With {.smstext = "Stop please", .port = 7}
-        Assert.True(gw.CheckKeyword(sms)) : Assert.Equal("p2", sms.processName)
+        Assert.True(gw.CheckKeyword(sms)) : Assert.Equal("p2", sms.processName) ' port 5's row first, then the one for every port
         sms = New DB.MSSQL.NewSMSBlock With {.smstext = "hello", .port = 5}
         Assert.True(gw.CheckKeyword(sms)) : Assert.Equal("p9", sms.processName)
         Assert.False(gw.CheckKeyword(New DB.MSSQL.NewSMSBlock With {.smstext = "hello", .port = 7}))

@@ -140,12 +140,24 @@ Public Class ServiceTests
                   Not File.ReadAllText(smtpLog).Contains("eesalert")) AndAlso DateTime.Now < until
             Threading.Thread.Sleep(200)
         Loop
-        monitor.Dispose()
         Assert.StartsWith("RuleID: 1", CStr(DbTests.Exec("SELECT SMSText FROM tblOutLog WHERE MSISDN=@p0", "6597770001")(0)("SMSText")))
         Dim mail As String = File.ReadAllText(smtpLog)
         Assert.Contains("ops@example.org", mail)
         Assert.Contains("Windows event alert", mail)
         Assert.Contains("eesalert", mail)
+        Assert.Equal(0, monitor.SentItemDT.Rows.Count)
+        ' The gateway database cannot be reached: the failure is recorded and the email still goes.
+        ees.EES_Connectionstring = "Data Source=127.0.0.1,1;Initial Catalog=EES;User ID=sa;Password=sa;Connect Timeout=2;"
+        Dim before As Integer = File.ReadAllText(smtpLog).Length
+        Write("eesalert", EventLogEntryType.Error, 6)
+        Assert.Equal("97770001", WaitRows(monitor.SentItemDT, 1).Single()("Mobile"))
+        Assert.NotEmpty(CStr(monitor.SentItemDT.Rows(0)("Status")))
+        until = DateTime.Now.AddSeconds(20)
+        Do While Not File.ReadAllText(smtpLog).Substring(before).Contains("eesalert") AndAlso DateTime.Now < until
+            Threading.Thread.Sleep(200)
+        Loop
+        monitor.Dispose()
+        Assert.Contains("eesalert", File.ReadAllText(smtpLog).Substring(before))
     End Sub
 
     <Fact>

@@ -210,7 +210,6 @@ Public Class MSSQL
             If dReader.Read Then
                 username = CStr(dReader("VGSMUser"))
                 userpassword = CStr(dReader("VGSMPassword"))
-                dReader.Close()
                 Return True
             Else
                 Return False
@@ -218,6 +217,7 @@ Public Class MSSQL
         Catch e As Exception
             Return False
         Finally
+            If Not dReader Is Nothing Then dReader.Close()
             cmdSQL.Dispose()
         End Try
     End Function
@@ -487,8 +487,6 @@ Public Class MSSQL
                         newSMS.Path = row("Path").ToString()
                         newSMS.Map = row("MapParameter").ToString()
                         Return True
-                    Else
-                        Return False
                     End If
                 ElseIf row("Keyword").ToString.Equals("*") Then
                     If newSMS.port = CInt(row("Port")) Or CInt(row("Port")) = 0 Then
@@ -549,12 +547,12 @@ Public Class MSSQL
             sText = smstext
             For i = 0 To maxsmscount - 1
                 smsPart = sText.Substring(0, 160)
-                sText = sText.Replace(smsPart, "")
+                sText = sText.Substring(smsPart.Length)
                 InsertSMSNow(msisdn, smsPart, ExtLinkID)
             Next
         Catch e As Exception
             smsPart = sText
-            InsertSMSNow(msisdn, smsPart, ExtLinkID)
+            If smsPart.Trim.Equals(String.Empty) = False Then InsertSMSNow(msisdn, smsPart, ExtLinkID)
         End Try
     End Sub
 
@@ -571,12 +569,12 @@ Public Class MSSQL
                 sText = smstext
                 For i = 0 To maxsmscount - 1
                     smsPart = sText.Substring(0, 160)
-                    sText = sText.Replace(smsPart, "")
+                    sText = sText.Substring(smsPart.Length)
                     InsertSMSNow(msisdn, smsPart, ExtLinkID)
                 Next
             Catch e As Exception
                 smsPart = sText
-                InsertSMSNow(msisdn, smsPart, ExtLinkID)
+                If smsPart.Trim.Equals(String.Empty) = False Then InsertSMSNow(msisdn, smsPart, ExtLinkID)
             End Try
         Next
     End Sub
@@ -594,12 +592,12 @@ Public Class MSSQL
                 sText = smstext
                 For i = 0 To maxsmscount - 1
                     smsPart = sText.Substring(0, 160)
-                    sText = sText.Replace(smsPart, "")
+                    sText = sText.Substring(smsPart.Length)
                     InsertSMSNow(msisdn, smsPart)
                 Next
             Catch e As Exception
                 smsPart = sText
-                InsertSMSNow(msisdn, smsPart)
+                If smsPart.Trim.Equals(String.Empty) = False Then InsertSMSNow(msisdn, smsPart)
             End Try
         Next
     End Sub
@@ -615,12 +613,12 @@ Public Class MSSQL
                 sText = smstext
                 For i = 0 To maxsmscount - 1
                     smsPart = sText.Substring(0, 160)
-                    sText = sText.Replace(smsPart, "")
+                    sText = sText.Substring(smsPart.Length)
                     InsertSMSNow(msisdn, smsPart, port)
                 Next
             Catch e As Exception
                 smsPart = sText
-                InsertSMSNow(msisdn, smsPart, port)
+                If smsPart.Trim.Equals(String.Empty) = False Then InsertSMSNow(msisdn, smsPart, port)
             End Try
         Next
     End Sub
@@ -702,14 +700,14 @@ Public Class MSSQL
                 End If
                 For i = 0 To MaxSMSCount - 1
                     smsPart = sText.Substring(0, smslen)
-                    sText = sText.Replace(smsPart, "")
+                    sText = sText.Substring(smsPart.Length)
                     If smsPart.Trim.Equals(String.Empty) = False Then
                         InsertSMS(mtsms, smsPart, Port, Schedule, ExtLinkID)
                     End If
                 Next
             Catch e As Exception
                 smsPart = sText
-                InsertSMS(mtsms, smsPart, Port, Schedule, ExtLinkID)
+                If smsPart.Trim.Equals(String.Empty) = False Then InsertSMS(mtsms, smsPart, Port, Schedule, ExtLinkID)
             End Try
         Next
     End Sub
@@ -899,14 +897,14 @@ Public Class MSSQL
 
             For i = 0 To MaxSMSCount - 1
                 smsPart = sText.Substring(0, smslen)
-                sText = sText.Replace(smsPart, "")
+                sText = sText.Substring(smsPart.Length)
                 If smsPart.Trim.Equals(String.Empty) = False Then
                     InsertNoResetSMS2(SenderID, MSISDN, smsPart, Port, Schedule, Priority, 2, ExtLinkID)
                 End If
             Next
         Catch e As Exception
             smsPart = sText
-            InsertNoResetSMS2(SenderID, MSISDN, smsPart, Port, Schedule, Priority, 2, ExtLinkID)
+            If smsPart.Trim.Equals(String.Empty) = False Then InsertNoResetSMS2(SenderID, MSISDN, smsPart, Port, Schedule, Priority, 2, ExtLinkID)
         End Try
 
     End Sub
@@ -1038,6 +1036,7 @@ Public Class MSSQL
         If CountryCode.Equals(String.Empty) Then
             Dim cfg As New Config(cs)
             CountryCode = cfg.CountryCode
+            cfg.Dispose()
             cfg = Nothing
         End If
         m = New cMobile(CountryCode)

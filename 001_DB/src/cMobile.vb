@@ -17,7 +17,10 @@ Class cMobile
                     S &= s1
                 End If
             Next
-            If S.StartsWith("0") Then
+            If S.StartsWith("00") Then
+                sMobile = S.Substring(2)
+                Return True
+            ElseIf S.StartsWith("0") Then
                 S = ccode & S.TrimStart("0"c)
                 sMobile = S
                 Return True

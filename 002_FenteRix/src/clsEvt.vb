@@ -293,8 +293,8 @@ Public Class clsEvt
 
     ''' <summary>
     ''' RapidSMS sends through the hosted gateway and records a row in dtSent. The other path queues
-    ''' the SMS in the local database and sends the email over SMTP, and it records nothing in
-    ''' dtSent.
+    ''' the SMS in the local database and sends the email over SMTP, and it records a row in dtSent
+    ''' only when one of them fails, with the error as its status.
     ''' </summary>
     Private Sub SendAlert(ByVal mobile As String, ByVal sms As String, ByVal emailaddr As String, ByVal emailbody As String, ByVal EvtCreatedOn As DateTime)
 
@@ -345,12 +345,10 @@ Public Class clsEvt
                             dr("Status") = "Other error"
                     End Select
 
-                    ' If the gateway call throws, this line is never reached and no row is
-                    ' recorded.
                     dtSent.Rows.Add(dr)
 
                 Catch ex As Exception
-
+                    dtSent.Rows.Add(Nothing, EvtCreatedOn, mobile, emailaddr, sms, Nothing, ex.Message)
                 Finally
                     ws.Dispose()
                 End Try
@@ -358,12 +356,15 @@ Public Class clsEvt
             Else
 
                 Try
-                    Dim mssqldb As New DB.MSSQL(.EES_Connectionstring)
-
-                    ' If queuing throws, the connection is not disposed and the email step is
-                    ' skipped.
-                    mssqldb.InsertSMSNow(mobile.Split(New [Char]() {";"c}), sms, .SMSMax)
-                    mssqldb.Dispose()
+                    Dim mssqldb As DB.MSSQL
+                    Try
+                        mssqldb = New DB.MSSQL(.EES_Connectionstring)
+                        mssqldb.InsertSMSNow(mobile.Split(New [Char]() {";"c}), sms, .SMSMax)
+                    Catch ex As Exception
+                        dtSent.Rows.Add(Nothing, EvtCreatedOn, mobile, emailaddr, sms, Nothing, ex.Message)
+                    Finally
+                        If Not mssqldb Is Nothing Then mssqldb.Dispose()
+                    End Try
 
                     If Not emailaddr.Equals(String.Empty) Then
                         Try
@@ -372,7 +373,7 @@ Public Class clsEvt
                             System.Web.Mail.SmtpMail.SmtpServer = .EES_SMTP
                             System.Web.Mail.SmtpMail.Send("noreply@alerts.example", emailaddr, "Windows event alert", emailbody)
                         Catch ex As Exception
-
+                            dtSent.Rows.Add(Nothing, EvtCreatedOn, mobile, emailaddr, sms, Nothing, ex.Message)
                         End Try
                     End If
 

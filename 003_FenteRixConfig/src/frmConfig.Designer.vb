@@ -871,7 +871,7 @@ Partial Class frmConfig
         '
         'DataGridTextBoxColumn1
         '
-        Me.DataGridTextBoxColumn1.Format = "dd-MMM-yyyy hh:mm:ss"
+        Me.DataGridTextBoxColumn1.Format = "dd-MMM-yyyy HH:mm:ss"
         Me.DataGridTextBoxColumn1.FormatInfo = Nothing
         Me.DataGridTextBoxColumn1.HeaderText = "Created On"
         Me.DataGridTextBoxColumn1.MappingName = "CreatedOn"

@@ -658,7 +658,7 @@ Partial Class frmConfig
         Me.IsDirty = True
     End Sub
 
-    Private Sub chkListItems_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkListItems.SelectedIndexChanged
+    Private Sub chkListItems_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkListItems.SelectedIndexChanged, chkListItems.ItemCheck
         Me.IsDirty = True
     End Sub
 
