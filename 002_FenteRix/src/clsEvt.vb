@@ -165,66 +165,66 @@ Public Class clsEvt
         End Try
 
         ' Each field is added only when its setting is on. Both texts always begin with the rule
-        ' ID. The email uses short labels and the SMS uses long ones.
+        ' ID. The SMS uses short labels and the email long ones.
         With evSettings
-            emailbody &= "RuleID: " & CStr(r("ID")) & System.Environment.NewLine
             sms &= "RuleID: " & CStr(r("ID")) & System.Environment.NewLine
+            emailbody &= "RuleID: " & CStr(r("ID")) & System.Environment.NewLine
 
             If .SendMsg_Type Then
-                emailbody &= "Type:" & LookUpEntryType(e.Entry.EntryType) & System.Environment.NewLine
-                sms &= "Entry type: " & LookUpEntryType2(e.Entry.EntryType) & System.Environment.NewLine
+                sms &= "Type:" & LookUpShortEntryType(e.Entry.EntryType) & System.Environment.NewLine
+                emailbody &= "Entry type: " & LookUpFullEntryType(e.Entry.EntryType) & System.Environment.NewLine
             End If
 
             If .SendMsg_Date Then
-                emailbody &= "Date:" & e.Entry.TimeGenerated.ToShortDateString() & System.Environment.NewLine
-                sms &= "Date: " & e.Entry.TimeGenerated.ToShortDateString() & System.Environment.NewLine
+                sms &= "Date:" & e.Entry.TimeGenerated.ToShortDateString() & System.Environment.NewLine
+                emailbody &= "Date: " & e.Entry.TimeGenerated.ToShortDateString() & System.Environment.NewLine
             End If
 
             If .SendMsg_Time Then
-                emailbody &= "Time:" & e.Entry.TimeGenerated.ToShortTimeString() & System.Environment.NewLine
-                sms &= "Time: " & e.Entry.TimeGenerated.ToShortTimeString() & System.Environment.NewLine
+                sms &= "Time:" & e.Entry.TimeGenerated.ToShortTimeString() & System.Environment.NewLine
+                emailbody &= "Time: " & e.Entry.TimeGenerated.ToShortTimeString() & System.Environment.NewLine
             End If
 
             If .SendMsg_Source Then
-                emailbody &= "Src:" & e.Entry.Source & System.Environment.NewLine
-                sms &= "Source: " & e.Entry.Source & System.Environment.NewLine
+                sms &= "Src:" & e.Entry.Source & System.Environment.NewLine
+                emailbody &= "Source: " & e.Entry.Source & System.Environment.NewLine
             End If
 
             If .SendMsg_Category Then
-                emailbody &= "Cat:" & e.Entry.Category & System.Environment.NewLine
-                sms &= "Category: " & e.Entry.Category & System.Environment.NewLine
+                sms &= "Cat:" & e.Entry.Category & System.Environment.NewLine
+                emailbody &= "Category: " & e.Entry.Category & System.Environment.NewLine
             End If
 
             If .SendMsg_EventID Then
-                emailbody &= "Evt:" & e.Entry.EventID.ToString() & System.Environment.NewLine
-                sms &= "Event ID: " & e.Entry.EventID.ToString() & System.Environment.NewLine
+                sms &= "Evt:" & e.Entry.EventID.ToString() & System.Environment.NewLine
+                emailbody &= "Event ID: " & e.Entry.EventID.ToString() & System.Environment.NewLine
             End If
 
             If .SendMsg_User Then
-                emailbody &= "User:" & e.Entry.UserName & System.Environment.NewLine
-                sms &= "User: " & e.Entry.UserName & System.Environment.NewLine
+                sms &= "User:" & e.Entry.UserName & System.Environment.NewLine
+                emailbody &= "User: " & e.Entry.UserName & System.Environment.NewLine
             End If
 
             If .SendMsg_Computer Then
-                emailbody &= "Computer:" & e.Entry.MachineName & System.Environment.NewLine
-                sms &= "Computer: " & e.Entry.MachineName & System.Environment.NewLine
+                sms &= "Computer:" & e.Entry.MachineName & System.Environment.NewLine
+                emailbody &= "Computer: " & e.Entry.MachineName & System.Environment.NewLine
             End If
 
             If .SendMsg_Description Then
-                emailbody &= "Description:" & e.Entry.Message & System.Environment.NewLine
-                sms &= "Description: " & e.Entry.Message & System.Environment.NewLine
+                sms &= "Description:" & e.Entry.Message & System.Environment.NewLine
+                emailbody &= "Description: " & e.Entry.Message & System.Environment.NewLine
             End If
 
-            SendAlert(mobile, emailbody, emailaddr, sms, e.Entry.TimeGenerated)
+            SendAlert(mobile, sms, emailaddr, emailbody, e.Entry.TimeGenerated)
         End With
 
     End Sub
 
     ''' <summary>
-    ''' Gives full type names for the SMS text. Any type not listed returns Nothing, which adds
+    ''' Gives full type names for the email body. Any type not listed returns Nothing, which adds
     ''' nothing to the text.
     ''' </summary>
-    Private Function LookUpEntryType2(ByVal et As EventLogEntryType) As String
+    Private Function LookUpFullEntryType(ByVal et As EventLogEntryType) As String
 
         Select Case et
             Case EventLogEntryType.Error
@@ -242,9 +242,9 @@ Public Class clsEvt
     End Function
 
     ''' <summary>
-    ''' Gives short type names for the email body. Any type not listed returns Nothing.
+    ''' Gives short type names for the SMS text. Any type not listed returns Nothing.
     ''' </summary>
-    Private Function LookUpEntryType(ByVal et As EventLogEntryType) As String
+    Private Function LookUpShortEntryType(ByVal et As EventLogEntryType) As String
 
         Select Case et
             Case EventLogEntryType.Error
