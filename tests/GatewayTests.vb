@@ -40,7 +40,7 @@ Public Class GatewayTests
     End Function
 
     Private Shared Sub CheckBalance(ByVal f As FenteRixConfig.frmConfig, ByVal user As String, ByVal pwd As String, ByVal pwd2 As String)
-        f.TabControl1.SelectedTab = f.tadAccount
+        f.TabControl1.SelectedTab = f.tabAccount
         f.txtUserName.Text = user
         f.txtPassword.Text = pwd
         f.txtPassword2.Text = pwd2

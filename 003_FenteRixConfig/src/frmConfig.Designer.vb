@@ -16,7 +16,7 @@ Partial Class frmConfig
 
     Friend WithEvents TabControl1 As System.Windows.Forms.TabControl
     Friend WithEvents tabConfig As System.Windows.Forms.TabPage
-    Friend WithEvents tadAccount As System.Windows.Forms.TabPage
+    Friend WithEvents tabAccount As System.Windows.Forms.TabPage
     Friend WithEvents Panel1 As System.Windows.Forms.Panel
     Friend WithEvents DataGrid1 As System.Windows.Forms.DataGrid
     Friend WithEvents btnSave As System.Windows.Forms.Button
@@ -123,7 +123,7 @@ Partial Class frmConfig
         Me.DataView1 = New System.Data.DataView
         Me.EvtConfig1 = New EvtConfig
         Me.Label22 = New System.Windows.Forms.Label
-        Me.tadAccount = New System.Windows.Forms.TabPage
+        Me.tabAccount = New System.Windows.Forms.TabPage
         Me.radEES = New System.Windows.Forms.RadioButton
         Me.radRapidSMS = New System.Windows.Forms.RadioButton
         Me.grpEES = New System.Windows.Forms.GroupBox
@@ -219,7 +219,7 @@ Partial Class frmConfig
         CType(Me.DataGrid1, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.DataView1, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.EvtConfig1, System.ComponentModel.ISupportInitialize).BeginInit()
-        Me.tadAccount.SuspendLayout()
+        Me.tabAccount.SuspendLayout()
         Me.grpEES.SuspendLayout()
         Me.grpRapidSMS.SuspendLayout()
         Me.grpProxy.SuspendLayout()
@@ -239,7 +239,7 @@ Partial Class frmConfig
         '
         Me.TabControl1.Controls.Add(Me.tabConfig)
         Me.TabControl1.Controls.Add(Me.tabRecipients)
-        Me.TabControl1.Controls.Add(Me.tadAccount)
+        Me.TabControl1.Controls.Add(Me.tabAccount)
         Me.TabControl1.Controls.Add(Me.tabService)
         Me.TabControl1.Controls.Add(Me.tabHistory)
         Me.TabControl1.Controls.Add(Me.tabRegister)
@@ -291,17 +291,17 @@ Partial Class frmConfig
         Me.Label22.TabIndex = 0
         Me.Label22.Text = "Source && Event ID: * implies all possible combinations"
         '
-        'tadAccount
+        'tabAccount
         '
-        Me.tadAccount.Controls.Add(Me.radEES)
-        Me.tadAccount.Controls.Add(Me.radRapidSMS)
-        Me.tadAccount.Controls.Add(Me.grpEES)
-        Me.tadAccount.Controls.Add(Me.grpRapidSMS)
-        Me.tadAccount.Location = New System.Drawing.Point(4, 22)
-        Me.tadAccount.Name = "tadAccount"
-        Me.tadAccount.Size = New System.Drawing.Size(1020, 404)
-        Me.tadAccount.TabIndex = 1
-        Me.tadAccount.Text = "Outbound Delivery"
+        Me.tabAccount.Controls.Add(Me.radEES)
+        Me.tabAccount.Controls.Add(Me.radRapidSMS)
+        Me.tabAccount.Controls.Add(Me.grpEES)
+        Me.tabAccount.Controls.Add(Me.grpRapidSMS)
+        Me.tabAccount.Location = New System.Drawing.Point(4, 22)
+        Me.tabAccount.Name = "tabAccount"
+        Me.tabAccount.Size = New System.Drawing.Size(1020, 404)
+        Me.tabAccount.TabIndex = 1
+        Me.tabAccount.Text = "Outbound Delivery"
         '
         'radEES
         '
@@ -1114,7 +1114,7 @@ Partial Class frmConfig
         CType(Me.DataGrid1, System.ComponentModel.ISupportInitialize).EndInit()
         CType(Me.DataView1, System.ComponentModel.ISupportInitialize).EndInit()
         CType(Me.EvtConfig1, System.ComponentModel.ISupportInitialize).EndInit()
-        Me.tadAccount.ResumeLayout(False)
+        Me.tabAccount.ResumeLayout(False)
         Me.grpEES.ResumeLayout(False)
         Me.grpRapidSMS.ResumeLayout(False)
         Me.grpProxy.ResumeLayout(False)
