@@ -49,11 +49,11 @@ Partial Class frmConfig
     Private Sub frmConfig_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         ' Yes saves, then closes. No closes without saving. Cancel keeps the form open.
         If Me.IsDirty Then
-            Dim intResponse As DialogResult
-            intResponse = MessageBox.Show("Do you wish to save the settings?", "Save settings", MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question)
-            If intResponse = DialogResult.Yes Then
+            Dim response As DialogResult
+            response = MessageBox.Show("Do you wish to save the settings?", "Save settings", MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question)
+            If response = DialogResult.Yes Then
                 Me.SaveSettings()
-            ElseIf intResponse = DialogResult.Cancel Then
+            ElseIf response = DialogResult.Cancel Then
                 e.Cancel = True
             End If
         End If
@@ -112,13 +112,13 @@ Partial Class frmConfig
         ' Both user name and password need at least 5 characters, and the two password boxes must
         ' match. All problems are collected into one message, separated by carriage returns.
         If txtUserName.Text.Length < 5 Then
-            msg += "User name is too short!" + Convert.ToChar(13)
+            msg += "User name is too short!" + vbCr
         End If
         If txtPassword.Text.Length < 5 Then
-            msg += "Password is too short!" + Convert.ToChar(13)
+            msg += "Password is too short!" + vbCr
         End If
         If Not txtPassword.Text.Equals(txtPassword2.Text) Then
-            msg += "Password does not match!" + Convert.ToChar(13)
+            msg += "Password does not match!" + vbCr
         End If
         If msg.Equals(String.Empty) Then
             Dim objGSM As Vgsm.vgsm
@@ -159,23 +159,22 @@ Partial Class frmConfig
         ' Create an event in the EventLog
         Dim msg As String = String.Empty
         If Me.cboLog.SelectedIndex < 0 Then
-            msg += "Log file is not selected." + Convert.ToChar(13)
+            msg += "Log file is not selected." + vbCr
         End If
         If Me.cboType.SelectedIndex < 0 Then
-            msg += "Event type is not selected." + Convert.ToChar(13)
+            msg += "Event type is not selected." + vbCr
         End If
         If Me.txtSource.Text.Equals(String.Empty) Then
-            msg += "Source is empty." + Convert.ToChar(13)
+            msg += "Source is empty." + vbCr
         End If
         If Me.txtEventID.Text.Equals(String.Empty) Then
-            msg += "EventID is empty." + Convert.ToChar(13)
+            msg += "EventID is empty." + vbCr
         End If
         If Me.txtDescription.Text.Equals(String.Empty) Then
-            msg += "Description is empty." + Convert.ToChar(13)
+            msg += "Description is empty." + vbCr
         End If
         If msg.Equals(String.Empty) Then
             Try
-                Dim elSystem As New System.Diagnostics.EventLog(Me.cboLog.SelectedValue.ToString())
                 ' The source must be registered before WriteEntry. If the source is already
                 ' registered under another log, the entry goes to that log, not the one selected
                 ' here.
@@ -199,7 +198,6 @@ Partial Class frmConfig
                     Case 4
                         System.Diagnostics.EventLog.WriteEntry(Me.txtSource.Text, Me.txtDescription.Text, EventLogEntryType.FailureAudit, CInt(Me.txtEventID.Text))
                 End Select
-                elSystem.Close()
                 MessageBox.Show("Event is created, please check!", "Event created", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Catch ex As Exception
                 MessageBox.Show(ex.Message, "Error writing to event log", MessageBoxButtons.OK, MessageBoxIcon.Error)
