@@ -1,4 +1,4 @@
-' Tests of the DB library (jobs 16-24 of JOBS.md, then the rules they rest on), through DB.MSSQL
+' Tests of the DB library (what it offers, then the rules it rests on), through DB.MSSQL
 ' and DB.Config against the SQL Server stand-in (stubs/sqlserver/start.sh). EES_CS names another server.
 ' Each test seeds the rows it needs on ports and numbers of its own, so the order does not matter.
 Imports System.Data.SqlClient
@@ -55,9 +55,9 @@ Public Class DbTests
         Return sb.ToString(0, n)
     End Function
 
-    ' ---- Jobs ----
+    ' ---- What the library offers ----
 
-    <Fact> Sub Job16_QueueOutgoingSms()
+    <Fact> Sub QueueOutgoingSms()
         ClearOut(16)
         gw.InsertSMS2("ALERTS", "8160 0016", "Disk full", 16, Now.AddMinutes(-1), 3, 1)
         Dim r = OutRows(16)
@@ -67,7 +67,7 @@ Public Class DbTests
         Assert.Equal({1, 0}, {gw.LocalSMSCount, gw.GlobalSMSCount})
     End Sub
 
-    <Fact> Sub Job17_AutoRouteQueuedSmsWithoutPort()
+    <Fact> Sub AutoRouteQueuedSmsWithoutPort()
         ClearOut(17, "6591700017")
         Exec("DELETE FROM tblRoute WHERE COMPort=@p0", 17)
         Exec("INSERT INTO tblRoute (MobileBegins,MobileEnds,COMPort) VALUES (@p0,@p1,@p2)", 6591700000L, 6591709999L, 17)
@@ -78,7 +78,7 @@ Public Class DbTests
         Assert.Equal(0, OutRows(0).Count)
     End Sub
 
-    <Fact> Sub Job18_FetchPendingSmsOfAPort()
+    <Fact> Sub FetchPendingSmsOfAPort()
         ClearOut(18)
         gw.InsertSMS("81800001", "low", 18, Now.AddMinutes(-2), 1, 2)
         gw.InsertSMS("81800002", "high", 18, Now.AddMinutes(-1), 3, 2)
@@ -91,7 +91,7 @@ Public Class DbTests
         Assert.Equal(1, gw.GetPendingSMS(18, 1).Rows.Count)
     End Sub
 
-    <Fact> Sub Job19_OutgoingStatus()
+    <Fact> Sub OutgoingStatus()
         ClearOut(19)
         gw.InsertSMS("81900019", "status", 19, Now.AddMinutes(-1), 2, 2)
         Dim id = CLng(OutRows(19)(0)("OutLogID"))
@@ -108,7 +108,7 @@ Public Class DbTests
         Assert.Equal(reported, OutRows(19)(0)("ReportTime"))
     End Sub
 
-    <Fact> Sub Job20_IncomingSms()
+    <Fact> Sub IncomingSms()
         Exec("DELETE FROM tblKeyword")
         Exec("INSERT INTO tblKeyword (Keyword,Port,ProcessID,ProcessName,IAction,Path,MapParameter) VALUES (@p0,@p1,@p2,@p3,@p4,@p5,@p6)",
              "BAL", 0, 4, "balance", "run", "/opt/bal", "msisdn")
@@ -122,7 +122,7 @@ Public Class DbTests
         Assert.Equal("done", Exec("SELECT Status FROM tblInLog WHERE InLogID=@p0", id)(0)(0))
     End Sub
 
-    <Fact> Sub Job21_Modems()
+    <Fact> Sub Modems()
         AddDevice(21, "O", "N", "Ready", "N", "N")
         AddDevice(121, "I", "Y", "Pause", "N", "N")
         Exec("DELETE FROM tblDevices WHERE VirtualPort=@p0", "Y")
@@ -143,13 +143,13 @@ Public Class DbTests
         Assert.Equal({"vuser", "vuser-pw"}, {user, pw})
     End Sub
 
-    <Fact> Sub Job22_UsageRecords()
+    <Fact> Sub UsageRecords()
         Exec("DELETE FROM tblUsages WHERE COMPort=@p0", 22)
         gw.InsertUsage("O", 3, 22)
         Assert.Equal({"O", "3"}, Exec("SELECT Direction, Credits FROM tblUsages WHERE COMPort=@p0", 22)(0).ItemArray.Select(Function(v) CStr(v)).ToArray())
     End Sub
 
-    <Fact> Sub Job23_ConfigStore()
+    <Fact> Sub ConfigStore()
         Exec("DELETE FROM tblConfig WHERE ModuleName=@p0", "Test23")
         Dim cfg As New DB.Config(Cs)
         Assert.Equal("fallback", cfg.GetValue("Test23", "Retries", "fallback"))
@@ -167,7 +167,7 @@ Public Class DbTests
         cfg.Dispose()
     End Sub
 
-    <Fact> Sub Job24_LicenceCountsAreZeroWithoutAValidKey()
+    <Fact> Sub LicenceCountsAreZeroWithoutAValidKey()
         Dim cfg As New DB.Config(Cs)
         Assert.Equal(0, cfg.GetLicenseCount("EES"))
         Assert.Equal(0, cfg.EESDevices)
