@@ -35,7 +35,7 @@ Public Class EvtSettings
     Public SendMsg_User As Boolean = False
     Public SendMsg_Computer As Boolean = False
     Public SendMsg_Description As Boolean = False
-    Public SMSMax as Integer
+    Public SMSMax As Integer
 
     Public licenseKey As String = String.Empty
 
